@@ -4,15 +4,15 @@ Imports MiniMapper
 ''' Turns repository rows into CicloEscolar objects. Every lookup returns Nothing when no row comes
 ''' back, and only the first row is used.
 ''' </summary>
-Friend Class CiclosEscolaresQuery
+Public Class CiclosEscolaresQuery
 
     Private ReadOnly _repository As CiclosEscolaresRepository
 
-    Friend Sub New(connectionString As String)
+    Public Sub New(connectionString As String)
         _repository = New CiclosEscolaresRepository(connectionString)
     End Sub
 
-    Friend Function GetCiclo(ciclo As String, periodo As String) As CicloEscolar
+    Public Function GetCiclo(ciclo As String, periodo As String) As CicloEscolar
         Dim dt As DataTable = _repository.GetCicloBD(ciclo, periodo)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
             Dim listaResultado As List(Of CicloEscolarDTO) = MapList(Of CicloEscolarDTO)(dt)
@@ -21,7 +21,7 @@ Friend Class CiclosEscolaresQuery
         Return Nothing
     End Function
 
-    Friend Function GetCicloInicial(ciclo As String, idTipoPeriodo As Integer) As CicloEscolar
+    Public Function GetCicloInicial(ciclo As String, idTipoPeriodo As Integer) As CicloEscolar
         ' False requests the first term of the year by ascending order.
         Dim dt As DataTable = _repository.GetCicloEscolarLimite(ciclo, idTipoPeriodo, False)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
@@ -31,7 +31,7 @@ Friend Class CiclosEscolaresQuery
         Return Nothing
     End Function
 
-    Friend Function GetCicloFinal(ciclo As String, idTipoPeriodo As Integer) As CicloEscolar
+    Public Function GetCicloFinal(ciclo As String, idTipoPeriodo As Integer) As CicloEscolar
         ' True requests the last term of the year by descending order.
         Dim dt As DataTable = _repository.GetCicloEscolarLimite(ciclo, idTipoPeriodo, True)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
@@ -41,7 +41,7 @@ Friend Class CiclosEscolaresQuery
         Return Nothing
     End Function
 
-    Friend Function GetCicloActualYAnterior(idTipoPeriodo As Integer, fecha As Date, esMapaCurricular As Boolean) As CiclosEscolaresResult
+    Public Function GetCicloActualYAnterior(idTipoPeriodo As Integer, fecha As Date, esMapaCurricular As Boolean) As CiclosEscolaresResult
         Dim ds As DataSet = _repository.RetornaCicloActualYAnterior(idTipoPeriodo, fecha)
 
         ' Only the first table is checked. Tables(1) is read below without a check, so the
@@ -66,7 +66,7 @@ Friend Class CiclosEscolaresQuery
 
     End Function
 
-    Friend Function GetCicloEscolarInscritos(idTipoPeriodo As Integer, fecha As Date) As CicloEscolar
+    Public Function GetCicloEscolarInscritos(idTipoPeriodo As Integer, fecha As Date) As CicloEscolar
         Dim dt As DataTable = _repository.RetornaCicloEscolarInscritosBD(idTipoPeriodo, fecha)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
             Dim resultado As List(Of CicloEscolarDTO) = MapList(Of CicloEscolarDTO)(dt)
@@ -75,7 +75,7 @@ Friend Class CiclosEscolaresQuery
         Return Nothing
     End Function
 
-    Friend Function GetCicloEscolarInicioCursos(idTipoPeriodo As Integer, fecha As Date) As CicloEscolarResult
+    Public Function GetCicloEscolarInicioCursos(idTipoPeriodo As Integer, fecha As Date) As CicloEscolarResult
         Dim dt As DataTable = _repository.RetornaCicloEscolarInicioCursosBD(idTipoPeriodo, fecha)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
 
@@ -87,7 +87,7 @@ Friend Class CiclosEscolaresQuery
         Return Nothing
     End Function
 
-    Friend Function GetCicloEscolarProcesoVigenteWEB(ciclo As String, periodo As String) As CicloEscolar
+    Public Function GetCicloEscolarProcesoVigenteWEB(ciclo As String, periodo As String) As CicloEscolar
         Dim dt As DataTable = _repository.RetornaCicloEscolarProcesoVigenteWEBBD(ciclo, periodo)
         ' A row whose first column is empty is treated as no result.
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso Not String.IsNullOrEmpty(CStr(dt.Rows(0)(0)))) Then
@@ -97,7 +97,7 @@ Friend Class CiclosEscolaresQuery
         Return Nothing
     End Function
 
-    Friend Function GetIdPeriodo(periodoLectivo As String) As Short
+    Public Function GetIdPeriodo(periodoLectivo As String) As Short
         Dim dt As DataTable = _repository.RetornaIdPeriodo(periodoLectivo)
 
         ' -1 means the periodoLectivo has no matching row.
@@ -106,7 +106,7 @@ Friend Class CiclosEscolaresQuery
         Return CShort(dt.Rows(0)("clave_tipo_periodo"))
     End Function
 
-    Friend Function GetUltimoCicloRegistrado(idTipoPeriodo As Integer) As CicloEscolar
+    Public Function GetUltimoCicloRegistrado(idTipoPeriodo As Integer) As CicloEscolar
         Dim dt As DataTable = _repository.UltimoCicloRegistradoDT(idTipoPeriodo)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) AndAlso dt.Rows.Count > 0 Then
             Dim resultado As List(Of CicloEscolarDTO) = MapList(Of CicloEscolarDTO)(dt)
@@ -119,7 +119,7 @@ Friend Class CiclosEscolaresQuery
     ''' The student's last term, taken from preinscription or inscription records for the given
     ''' career, plan, generation and process.
     ''' </summary>
-    Friend Function GetCicloEscolarUltimoRegistro(claveUnica As Long, carrera As String, plan As Short, generacion As Short, idProceso As String) As CicloEscolar
+    Public Function GetCicloEscolarUltimoRegistro(claveUnica As Long, carrera As String, plan As Short, generacion As Short, idProceso As String) As CicloEscolar
         Dim dt As DataTable = _repository.GetCicloEscolarUltimaPreinscripcionOInscripcion(claveUnica, carrera, plan, generacion, idProceso)
         If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
             Dim resultado As List(Of CicloEscolarDTO) = MapList(Of CicloEscolarDTO)(dt)
