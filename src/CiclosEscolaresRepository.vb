@@ -178,7 +178,7 @@ Friend Class CiclosEscolaresRepository
             {"@id_proceso", idProceso}
         }
 
-        Return _consultor.Ejecutar(procedimiento, False, SqlHelper.Enumeradores.TipoResultado.DataTable, parameters)
+        Return _consultor.Ejecutar(procedimiento, True, SqlHelper.Enumeradores.TipoResultado.DataTable, parameters)
     End Function
 
 End Class
