@@ -4,7 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 if ! command -v pg_ctlcluster >/dev/null || [ ! -d /usr/lib/postgresql/15 ]; then
-    apt-get update && apt-get install -y postgresql-15
+    apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y postgresql-15
 fi
 pg_ctlcluster 15 main status >/dev/null || pg_ctlcluster 15 main start
 psql() { runuser -u postgres -- psql -q -v ON_ERROR_STOP=1 "$@"; }
