@@ -6,7 +6,7 @@ cd "$(dirname "$0")/.."
 if ! command -v pg_ctlcluster >/dev/null || [ ! -x /usr/lib/postgresql/15/bin/postgres ]; then
     apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y postgresql-15
 fi
-# A server started at boot may still be coming up behind a stale socket: wait until it answers.
+# A server left from boot may still be starting or shutting down: start one if none runs, until it answers.
 for _ in $(seq 30); do
     pg_isready -q && break
     pg_ctlcluster 15 main status >/dev/null || pg_ctlcluster 15 main start || true
