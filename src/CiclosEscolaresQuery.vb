@@ -108,7 +108,7 @@ Public Class CiclosEscolaresQuery
 
     Public Function GetUltimoCicloRegistrado(idTipoPeriodo As Integer) As CicloEscolar
         Dim dt As DataTable = _repository.UltimoCicloRegistradoDT(idTipoPeriodo)
-        If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) AndAlso dt.Rows.Count > 0 Then
+        If (dt IsNot Nothing AndAlso dt.Rows.Count > 0) Then
             Dim resultado As List(Of CicloEscolarDTO) = MapList(Of CicloEscolarDTO)(dt)
             Return CicloEscolarMappingProfile.Map(resultado(0))
         End If
