@@ -13,7 +13,7 @@ Friend Class CiclosEscolaresRepository
     ''' Intersemester rows are excluded, so intersemester data arrives only through
     ''' fn_obtenerIntersemestral.
     ''' </summary>
-    Friend Function GetCicloEscolarLimite(ciclo As String, idTipoPeriodo As Integer, utlimo As Boolean) As DataTable
+    Friend Function GetCicloEscolarLimite(ciclo As String, idTipoPeriodo As Integer, ultimo As Boolean) As DataTable
         ' Only one CASE gives values on each call, and the other is NULL for every row. With
         ' orders 1 and 2, True returns 2 and False returns 1.
         Dim sQuery As String = "SELECT TOP 1 
@@ -35,14 +35,14 @@ Friend Class CiclosEscolaresRepository
                                 	AND DP.intersemestral = 0
                                     AND DP.clave_tipo_periodo = @tipoPeriodo
                                 ORDER BY  
-                                	CASE WHEN @utlimo = 1 THEN DP.orden END DESC,
-                                    CASE WHEN @utlimo = 0 THEN DP.orden END ASC;
+                                	CASE WHEN @ultimo = 1 THEN DP.orden END DESC,
+                                    CASE WHEN @ultimo = 0 THEN DP.orden END ASC;
                                 "
 
         Dim parameters As New Dictionary(Of String, Object)
         parameters.Add("@ciclo", ciclo)
         parameters.Add("@tipoPeriodo", idTipoPeriodo)
-        parameters.Add("@utlimo", utlimo)
+        parameters.Add("@ultimo", ultimo)
 
         ' False means the text is a query. Stored procedure calls pass True.
         Return _consultor.Ejecutar(sQuery, False, SqlHelper.Enumeradores.TipoResultado.DataTable, parameters)
